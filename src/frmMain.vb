@@ -133,7 +133,7 @@ Public Class frmMain
 			' If A-Z key, change text in command textbox and scroll it to the right so it shows the caret (last character typed)
 			If CInt(oKey) >= Keys.A AndAlso CInt(oKey) <= Keys.Z Then
 				txtCommand.Text += If(bShiftPressed, oKey.ToString.ToUpper, oKey.ToString.ToLower)
-				txtCommand.Select(0, txtCommand.Text.Length)
+				txtCommand.Select(txtCommand.Text.Length, 0)
 				txtCommand.ScrollToCaret()
 				txtCommand.Focus()
 			End If
