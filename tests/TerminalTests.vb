@@ -21,6 +21,16 @@ Public Class TerminalTests
         Return m_oMain.txtHistory.Text
     End Function
 
+    ''' <summary>
+    ''' The main window is connected, and of the two devices only the one at index is open.
+    ''' </summary>
+    Private Sub AssertConnectedTo(index As Integer)
+        Assert.True(m_oMain.pnlCommand.Visible)
+        Assert.True(m_oMain.mnuSendFile.Enabled)
+        Assert.True(IsOpen(index))
+        Assert.False(IsOpen(1 - index))
+    End Sub
+
     <Fact>
     Public Sub StartShowsTheMainWindowAndTheConnectDialog()
         m_oMain = New frmMain
@@ -54,10 +64,7 @@ Public Class TerminalTests
     <Fact>
     Public Sub ConnectByDescriptionOpensTheDeviceAndTurnsConnected()
         m_oMain = Start(ByDescription())
-        Assert.True(m_oMain.pnlCommand.Visible)
-        Assert.True(m_oMain.mnuSendFile.Enabled)
-        Assert.True(IsOpen(0))
-        Assert.False(IsOpen(1))
+        AssertConnectedTo(0)
     End Sub
 
     <Fact>
@@ -66,17 +73,13 @@ Public Class TerminalTests
                                     dialog.txtVID.Text = "0403"
                                     dialog.txtPID.Text = "6010"
                                 End Sub))
-        Assert.True(m_oMain.pnlCommand.Visible)
-        Assert.True(IsOpen(1))
-        Assert.False(IsOpen(0))
+        AssertConnectedTo(1)
     End Sub
 
     <Fact>
     Public Sub ConnectByListChoiceOpensTheChosenRow()
         m_oMain = Start(Connect(Sub(dialog) dialog.lvList.Items(1).Selected = True))
-        Assert.True(m_oMain.pnlCommand.Visible)
-        Assert.True(IsOpen(1))
-        Assert.False(IsOpen(0))
+        AssertConnectedTo(1)
     End Sub
 
     <Fact>
