@@ -231,8 +231,9 @@ Public MustInherit Class FTDIUSBDevice
             Dim devinfos As FT_DEVICE_INFO() = GetDeviceInfoList()
             ' The first device in enumeration order that matches is opened.
             For i = 0 To devinfos.Count - 1
-                ' ID is the value the driver reports for the device, compared as-is with vidpid.
-                If devinfos(i).ID = vidpid Then
+                ' ID is the value the driver reports for the device, compared with vidpid's 32 bits,
+                ' so a VID of 8000 or more, which makes vidpid negative, matches too.
+                If devinfos(i).ID = (vidpid And &HFFFFFFFFL) Then
                     ' For example, channel "A" picks the device whose serial number ends in A.
                     ' Nothing accepts any match.
                     If channel Is Nothing OrElse devinfos(i).SerialNumber.EndsWith(channel) Then

@@ -58,8 +58,8 @@ Public Class dlgConnect
             With lvList.Items.Add(device.Description)
                 ' ID packs the VID in the high 16 bits and the PID in the low 16, e.g. &H04036001
                 ' gives VID "0403" and PID "6001".
-                vid = CInt(device.ID) \ &H10000
-                .SubItems.AddRange({Hex(vid).PadLeft(4, "0"c), Hex(device.ID - vid * &H10000).PadLeft(4, "0"c)})
+                vid = CInt(device.ID \ &H10000)
+                .SubItems.AddRange({Hex(vid).PadLeft(4, "0"c), Hex(device.ID Mod &H10000).PadLeft(4, "0"c)})
                 ' Tag keeps the device's position in the returned list, which ConnectByIndex
                 ' expects.
                 .Tag = .Index
@@ -114,9 +114,12 @@ Public Class dlgConnect
             Case ConnectByEnum.Description
                 connected = m_oUSBDevice.ConnectByDescription(txtDescription.Text)
             Case ConnectByEnum.ID
-                ' VID and PID are read as hex and packed as in the list. Empty or non-hex text
-                ' throws, and a VID of 8000 or more overflows Integer.
-                connected = m_oUSBDevice.ConnectByVIDPID(Integer.Parse(txtVID.Text, Globalization.NumberStyles.HexNumber) * &H10000 + Integer.Parse(txtPID.Text, Globalization.NumberStyles.HexNumber))
+                ' VID and PID are read as 16-bit hex and packed as in the list; the shift keeps a VID
+                ' of 8000 or more from overflowing Integer. Empty or non-hex text connects to nothing.
+                Dim vid, pid As UShort
+                If UShort.TryParse(txtVID.Text, Globalization.NumberStyles.HexNumber, Nothing, vid) AndAlso UShort.TryParse(txtPID.Text, Globalization.NumberStyles.HexNumber, Nothing, pid) Then
+                    connected = m_oUSBDevice.ConnectByVIDPID(CInt(vid) << 16 Or pid)
+                End If
             Case ConnectByEnum.Index
                 If lvList.SelectedItems.Count = 1 Then
                     connected = m_oUSBDevice.ConnectByIndex(CInt(lvList.SelectedItems(0).Tag))

@@ -52,11 +52,11 @@ Public Class TerminalTests
         m_oMain = Start(Sub(dialog)
                             Pump(Function() Not dialog.pnlLoading.Visible)
                             Dim rows = dialog.lvList.Items.Cast(Of ListViewItem).Select(Function(row) String.Join("|", row.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text)))
-                            Assert.Equal({"USB Serial Converter|0403|6001", "Dual RS232-HS A|0403|6010"}, rows)
+                            Assert.Equal({"USB Serial Converter|0403|6001", "Dual RS232-HS A|0403|6010", "Other Vendor|9AC4|6001"}, rows)
                             Raise(dialog.lnkRefreshList, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(dialog.lnkRefreshList.Links(0)))
                             Assert.True(dialog.pnlLoading.Visible)
                             Pump(Function() Not dialog.pnlLoading.Visible)
-                            Assert.Equal(2, dialog.lvList.Items.Count)
+                            Assert.Equal(3, dialog.lvList.Items.Count)
                             dialog.btnCancel.PerformClick()
                         End Sub)
     End Sub
@@ -74,6 +74,22 @@ Public Class TerminalTests
                                     dialog.txtPID.Text = "6010"
                                 End Sub))
         AssertConnectedTo(1)
+
+        ' A VID of 8000 or more is found too, and an empty PID connects to nothing.
+        Dim message As Boolean
+        WhenShown("Could Not Connect", Sub(box)
+                                           message = True
+                                           box.Close()
+                                       End Sub)
+        WhenShown("Connect", Sub(dialog) Connect(Sub(d)
+                                                     d.txtVID.Text = "9AC4"
+                                                     d.txtPID.Text = "6001"
+                                                 End Sub)(CType(dialog, dlgConnect)))
+        m_oMain.mnuConnect.PerformClick()
+        Assert.True(IsOpen(2))
+        WhenShown("Connect", Sub(dialog) Connect(Sub(d) d.optVIDPID.Checked = True)(CType(dialog, dlgConnect)))
+        m_oMain.mnuConnect.PerformClick()
+        Assert.True(message)
     End Sub
 
     <Fact>

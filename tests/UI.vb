@@ -5,7 +5,7 @@ Imports System.Reflection
 ''' and link events of their controls and waits for what the program does in the background.
 ''' </summary>
 Module UI
-    Public Const Devices As String = "04036001,FT1A2B3C,USB Serial Converter;04036010,FT4D5E6FA,Dual RS232-HS A"
+    Public Const Devices As String = "04036001,FT1A2B3C,USB Serial Converter;04036010,FT4D5E6FA,Dual RS232-HS A;9AC46001,FT9AC4,Other Vendor"
 
     Sub New()
         ' The driver stand-in reads its devices on its first call.
