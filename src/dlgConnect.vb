@@ -54,6 +54,8 @@ Public Class dlgConnect
 
     Private Sub PopulateDeviceList(ByVal devices() As FTDIUSBDevice.FT_DEVICE_INFO)
         Dim vid As Integer
+        ' Cleared here too, so that rows from an earlier refresh that ended first are not kept.
+        lvList.Items.Clear()
         For Each device As FTDIUSBDevice.FT_DEVICE_INFO In devices
             With lvList.Items.Add(device.Description)
                 ' ID packs the VID in the high 16 bits and the PID in the low 16, e.g. &H04036001
