@@ -2,9 +2,10 @@ Imports System.Runtime.InteropServices
 
 ''' <summary>
 ''' Pins one object so native code can use its address. Keep the instance alive only for the native
-''' call, then dispose it.
+''' call, then dispose it. Only reference types, such as arrays: a structure would be pinned as a boxed
+''' copy, and what native code writes would never reach the caller's variable.
 ''' </summary>
-Public Class PinPtr(Of SomeType)
+Public Class PinPtr(Of SomeType As Class)
     Implements IDisposable
 
     Private disposedValue As Boolean = False        ' To detect redundant calls
