@@ -49,6 +49,8 @@ Public Class PinArray(Of SomeType)
         ' Checking m_ptr and then zeroing it makes a second Dispose do nothing.
         If m_ptr <> IntPtr.Zero Then
             For i As Integer = 0 To m_array.Count - 1
+                ' Frees what StructureToPtr allocated for the element's strings and arrays first.
+                Marshal.DestroyStructure(m_array(i), GetType(SomeType))
                 Marshal.FreeHGlobal(m_array(i))
             Next
             Marshal.FreeHGlobal(m_ptr)
