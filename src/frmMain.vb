@@ -32,6 +32,8 @@ Public Class frmMain
 		Dim oDialogResult = oDialog.ShowDialog
 		' Any other result, such as Cancel, leaves the current state unchanged.
 		If oDialogResult = Windows.Forms.DialogResult.OK Then
+			' The device connected before, if any, is closed before it is replaced.
+			m_oUSBDevice.Close()
 			m_oUSBDevice = oDialog.USBDevice
 			Me.Connected = True
 		ElseIf oDialogResult = Windows.Forms.DialogResult.Abort Then
