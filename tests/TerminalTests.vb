@@ -76,11 +76,7 @@ Public Class TerminalTests
         AssertConnectedTo(1)
 
         ' A VID of 8000 or more is found too, and an empty PID connects to nothing.
-        Dim message As Boolean
-        WhenShown("Could Not Connect", Sub(box)
-                                           message = True
-                                           box.Close()
-                                       End Sub)
+        Dim message = WhenCouldNotConnect()
         WhenShown("Connect", Sub(dialog) Connect(Sub(d)
                                                      d.txtVID.Text = "9AC4"
                                                      d.txtPID.Text = "6001"
@@ -89,7 +85,7 @@ Public Class TerminalTests
         Assert.True(IsOpen(2))
         WhenShown("Connect", Sub(dialog) Connect(Sub(d) d.optVIDPID.Checked = True)(CType(dialog, dlgConnect)))
         m_oMain.mnuConnect.PerformClick()
-        Assert.True(message)
+        Assert.True(message())
     End Sub
 
     <Fact>
@@ -117,14 +113,10 @@ Public Class TerminalTests
         Assert.True(m_oMain.pnlCommand.Visible)
         Assert.True(IsOpen(0))
 
-        Dim message As Boolean
-        WhenShown("Could Not Connect", Sub(box)
-                                           message = True
-                                           box.Close()
-                                       End Sub)
+        Dim message = WhenCouldNotConnect()
         WhenShown("Connect", Sub(dialog) ByDescription("No Such Device")(CType(dialog, dlgConnect)))
         m_oMain.mnuConnect.PerformClick()
-        Assert.True(message)
+        Assert.True(message())
         Assert.False(m_oMain.pnlCommand.Visible)
         Assert.False(IsOpen(0))
     End Sub

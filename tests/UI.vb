@@ -28,6 +28,18 @@ Module UI
     End Sub
 
     ''' <summary>
+    ''' Closes the "Could Not Connect" message once it is shown; the function returned tells whether it was.
+    ''' </summary>
+    Function WhenCouldNotConnect() As Func(Of Boolean)
+        Dim shown As Boolean
+        WhenShown("Could Not Connect", Sub(box)
+                                           shown = True
+                                           box.Close()
+                                       End Sub)
+        Return Function() shown
+    End Function
+
+    ''' <summary>
     ''' Shows the main window as the program starts it and answers the Connect dialog it opens.
     ''' </summary>
     Function Start(answer As Action(Of dlgConnect)) As frmMain
