@@ -224,9 +224,8 @@ Public MustInherit Class FTDIUSBDevice
     ''' <param name="channel">Serial number suffix of the channel, or Nothing for the first match</param>
     ''' <returns></returns>
     Public Function OpenByVIDPID(vidpid As Integer, Optional channel As String = Nothing) As Boolean
-        ' Starts as 2, the same number as FT_DEVICE_NOT_FOUND. So FT_Status reads as not found
-        ' when nothing matches or enumeration throws.
-        Dim StatusCopy As UInteger = FT_OPEN_BY_DESCRIPTION
+        ' FT_Status reads as not found when nothing matches or enumeration throws.
+        Dim StatusCopy As UInteger = FT_DEVICE_NOT_FOUND
         Try
             Dim devinfos As FT_DEVICE_INFO() = GetDeviceInfoList()
             ' The first device in enumeration order that matches is opened.
