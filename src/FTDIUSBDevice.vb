@@ -10,10 +10,10 @@ Imports System.Text
 <CLSCompliant(False)>
 Public MustInherit Class FTDIUSBDevice
     ' FT_STATUS
-    Protected Const FT_OK As UInteger = 0
     ''' <summary>
     ''' Status codes returned by every driver call. FT_Status holds the most recent one.
     ''' </summary>
+    Protected Const FT_OK As UInteger = 0
     Protected Const FT_INVALID_HANDLE As UInteger = 1
     Protected Const FT_DEVICE_NOT_FOUND As UInteger = 2
     Protected Const FT_DEVICE_NOT_OPENED As UInteger = 3
@@ -38,10 +38,10 @@ Public MustInherit Class FTDIUSBDevice
 
     Protected Const FT_BITS_8 As Byte = 8
     Protected Const FT_BITS_7 As Byte = 7
+    Protected Const FT_STOP_BITS_1 As Byte = 0
     ''' <summary>
     ''' The code for two stop bits is 2, not 1.
     ''' </summary>
-    Protected Const FT_STOP_BITS_1 As Byte = 0
     Protected Const FT_STOP_BITS_2 As Byte = 2
     Protected Const FT_PARITY_NONE As Byte = 0
     Protected Const FT_PARITY_ODD As Byte = 1
