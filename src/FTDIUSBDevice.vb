@@ -363,7 +363,7 @@ Public MustInherit Class FTDIUSBDevice
             ' UInteger.
             If FT_CreateDeviceInfoList(ftDevCount) = FT_OK AndAlso ftDevCount > 0 Then
                 ReDim ftDeviceInfoList(CInt(ftDevCount) - 1)
-                For i As UInteger = 0 To CUInt(ftDevCount - 1)
+                For i As UInteger = 0 To ftDevCount - 1
                     With ftDeviceInfoList(i)
                         ' Set before the detail call because .Index is the index passed to it.
                         .Index = i
@@ -378,10 +378,10 @@ Public MustInherit Class FTDIUSBDevice
                         ' still hold the text.
                         sn.Free()
                         desc.Free()
-                        .SerialNumber = System.Text.Encoding.ASCII.GetString(serialnbr)
+                        .SerialNumber = Encoding.ASCII.GetString(serialnbr)
                         ' Keeps only the text before the first NUL.
                         .SerialNumber = .SerialNumber.Remove(.SerialNumber.IndexOf(vbNullChar))
-                        .Description = System.Text.Encoding.ASCII.GetString(description)
+                        .Description = Encoding.ASCII.GetString(description)
                         .Description = .Description.Remove(.Description.IndexOf(vbNullChar))
                     End With
                 Next
