@@ -2,7 +2,7 @@ Public Class dlgConnect
 
     Private m_oUSBDevice As clsUSBDevice
 
-    Public ReadOnly Property USBDevice() As FTermDI.clsUSBDevice
+    Public ReadOnly Property USBDevice() As clsUSBDevice
         Get
             Return m_oUSBDevice
         End Get
@@ -53,15 +53,13 @@ Public Class dlgConnect
     End Sub
 
     Private Sub PopulateDeviceList(ByVal devices() As FTDIUSBDevice.FT_DEVICE_INFO)
-        Dim vid As Integer
         ' Cleared here too, so that rows from an earlier refresh that ended first are not kept.
         lvList.Items.Clear()
         For Each device As FTDIUSBDevice.FT_DEVICE_INFO In devices
             With lvList.Items.Add(device.Description)
                 ' ID packs the VID in the high 16 bits and the PID in the low 16, e.g. &H04036001
                 ' gives VID "0403" and PID "6001".
-                vid = CInt(device.ID \ &H10000)
-                .SubItems.AddRange({Hex(vid).PadLeft(4, "0"c), Hex(device.ID Mod &H10000).PadLeft(4, "0"c)})
+                .SubItems.AddRange({Hex(device.ID \ &H10000).PadLeft(4, "0"c), Hex(device.ID Mod &H10000).PadLeft(4, "0"c)})
                 ' Tag keeps the device's position in the returned list, which ConnectByIndex
                 ' expects.
                 .Tag = .Index
