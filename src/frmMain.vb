@@ -98,7 +98,7 @@ Public Class frmMain
 
 	Private Sub AddHistory(ByVal text As String)
 		' NUL characters are removed before the text is appended.
-		m_oHistory.AppendLine(text.Replace(Convert.ToChar(0), ""))
+		m_oHistory.AppendLine(text.Replace(vbNullChar, ""))
 		txtHistory.Text = m_oHistory.ToString
 		txtHistory.Select(txtHistory.Text.Length, 0)
 		txtHistory.ScrollToCaret()
@@ -128,12 +128,12 @@ Public Class frmMain
 			Dim oKey As Keys = e.KeyData
 			' Shift is removed so the A-Z range test sees the bare key; any other modifier, such
 			' as Ctrl, keeps the value outside the range.
-			Dim bShiftPressed As Boolean = CBool(CInt(e.KeyData) And CInt(Keys.Shift))
+			Dim bShiftPressed As Boolean = CBool(e.KeyData And Keys.Shift)
 			If bShiftPressed Then
 				oKey = oKey Xor Keys.Shift
 			End If
 			' If A-Z key, change text in command textbox and scroll it to the right so it shows the caret (last character typed)
-			If CInt(oKey) >= Keys.A AndAlso CInt(oKey) <= Keys.Z Then
+			If oKey >= Keys.A AndAlso oKey <= Keys.Z Then
 				txtCommand.Text += If(bShiftPressed, oKey.ToString.ToUpper, oKey.ToString.ToLower)
 				txtCommand.Select(txtCommand.Text.Length, 0)
 				txtCommand.ScrollToCaret()
@@ -145,9 +145,9 @@ Public Class frmMain
 	Private Sub txtCommand_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtCommand.KeyDown
 		' Index -1 means nothing recalled; 0 is the newest command. Up moves to older entries and
 		' stops at the oldest; Down stops at 0 and never returns to -1.
-		If Not m_iCommandHistoryIndex + 1 >= m_oCommandHistory.Count AndAlso e.KeyCode = Keys.Up Then
+		If m_iCommandHistoryIndex + 1 < m_oCommandHistory.Count AndAlso e.KeyCode = Keys.Up Then
 			m_iCommandHistoryIndex += 1
-		ElseIf Not m_iCommandHistoryIndex - 1 < 0 AndAlso e.KeyCode = Keys.Down Then
+		ElseIf m_iCommandHistoryIndex > 0 AndAlso e.KeyCode = Keys.Down Then
 			m_iCommandHistoryIndex -= 1
 		Else
 			Return
