@@ -16,7 +16,7 @@ Public Class PinArray(Of SomeType)
             Dim size As Integer = Marshal.SizeOf(data(0))
             ReDim m_array(0 To count - 1)
             ' One pointer slot per element, e.g. 3 elements take 24 bytes in a 64-bit process.
-            m_ptr = Marshal.AllocHGlobal((count) * Marshal.SizeOf(m_array(0)))
+            m_ptr = Marshal.AllocHGlobal(count * Marshal.SizeOf(m_array(0)))
             For i As Integer = 0 To count - 1
                 m_array(i) = Marshal.AllocHGlobal(size)
                 Marshal.StructureToPtr(data(i), m_array(i), False)
