@@ -3,7 +3,7 @@ Imports System.IO
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The jobs of shared/JOBS.md, run through the main window and the Connect dialog against the driver
+''' What the terminal does, run through the main window and the Connect dialog against the driver
 ''' stand-in, whose devices echo what they are sent.
 ''' </summary>
 Public Class TerminalTests
